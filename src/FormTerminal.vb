@@ -643,9 +643,9 @@ Public Class FormTerminal
 
             If OpenFileDialog1.ShowDialog() = Windows.Forms.DialogResult.OK Then
                 Dim PossiblePath As String = OpenFileDialog1.FileName
-                ' LastIndexOf is zero-based, so adding 1 keeps the trailing backslash. Example:
+                ' LastIndexOf is zero-based, so adding 1 keeps the trailing separator. Example:
                 ' "C:\certs\a.pem" gives 9 and stores "C:\certs\".
-                Dim length As Integer = PossiblePath.LastIndexOf("\") + 1
+                Dim length As Integer = PossiblePath.LastIndexOf(IO.Path.DirectorySeparatorChar) + 1
                 My.Settings.ReportsPath = Mid$(PossiblePath, 1, length)
                 path = PossiblePath
             End If
@@ -677,7 +677,7 @@ Public Class FormTerminal
 
             If SaveFileDialog1.ShowDialog() = Windows.Forms.DialogResult.OK Then
                 Dim PossiblePath As String = SaveFileDialog1.FileName
-                Dim length As Integer = PossiblePath.LastIndexOf("\") + 1
+                Dim length As Integer = PossiblePath.LastIndexOf(IO.Path.DirectorySeparatorChar) + 1
                 My.Settings.ReportsPath = Mid$(PossiblePath, 1, length)
                 path = PossiblePath
             End If
