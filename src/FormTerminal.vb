@@ -593,7 +593,11 @@ Public Class FormTerminal
     End Sub
 
     Private Sub UpdateErrorDisplay()
-
+        Dim names() As String = {"Break", "LptDeviceNotSelected", "RxFrame", "LptIOError", "UnsupportedMode", "LptOutOfPaper", "RxOverrun", "LptTimeOut", "RxOverflow", "RxParity", "TxFull"}
+        Dim counts() As UInt64 = {ComErr_Break, ComErr_LptDeviceNotSelected, ComErr_RxFrame, ComErr_LptIOError, ComErr_UnsupportedMode, ComErr_LptOutOfPaper, ComErr_RxOverrun, ComErr_LptTimeOut, ComErr_RxOverflow, ComErr_RxParity, ComErr_TxFull}
+        For i As Integer = 0 To names.Length - 1
+            If counts(i) > 0 Then AddTextToTextBox("Line error " + names(i) + ": " + counts(i).ToString)
+        Next
     End Sub
 
     ''' <summary>
