@@ -46,6 +46,7 @@ Module Tests
         For Each name In {Instrument, Silent, Missing, Passing}
             IO.File.Delete(name)
         Next
+        IO.Directory.Delete(folder, True)
         Console.WriteLine(passed & " passed, " & failed & " failed")
         Environment.Exit(If(failed = 0, 0, 1))
     End Sub
@@ -81,6 +82,10 @@ Module Tests
     End Sub
 
     Sub UpdateTest()
+        IO.File.WriteAllText(folder & "empty.pem", "")
+        Answer("Open", folder & "empty.pem")
+        Click("BtnWrite")
+        Expect(Find("lblStatusWrite").Text = "Write bytes: 0" AndAlso Find("btnRead").Enabled, "an empty file was sent")
         Answer("Open", folder & "new.pem")
         Click("BtnWrite")
         Expect(WaitFor(Function() Log.Contains("UPDATE CERTIFICATE SUCCESS") OrElse Log.Contains("FAILURE") OrElse Log.Contains("Failed"), 90), "no end: " & Log)
@@ -114,6 +119,14 @@ Module Tests
         IO.File.Delete(Passing)
         Expect(WaitFor(Function() Not Combo.Items.Contains(Passing), 10), "removal still listed")
         Expect(CStr(Combo.SelectedItem) = Instrument AndAlso Find("btnRead").Enabled, "choice lost on removal")
+        p = Link(Passing, "cat >/dev/null")
+        Expect(WaitFor(Function() Combo.Items.Contains(Passing), 10), "second arrival not listed")
+        Combo.SelectedItem = Passing
+        Click("btnRead")
+        Answer("OK")
+        p.Kill()
+        IO.File.Delete(Passing)
+        Expect(WaitFor(Function() shown IsNot Nothing, 10) AndAlso shown.Contains("in-use by this application was removed"), "box said " & shown)
     End Sub
 
     Sub LineErrorTest()
