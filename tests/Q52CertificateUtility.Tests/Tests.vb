@@ -74,10 +74,12 @@ Module Tests
     End Sub
 
     Sub SaveTest()
+        ' The dialogs open in ReportsPath; left empty, Mono's dialog may start in a folder that is gone.
+        Dim settings As Object = form.GetType().Assembly.GetType("Q52CertificateUtility.My.MySettings").GetProperty("Default").GetValue(Nothing)
+        settings.ReportsPath = IO.Path.GetTempPath()
         Answer("Save", folder & "saved.pem")
         Click("btnSaveCert")
         Expect(IO.File.ReadAllBytes(folder & "saved.pem").SequenceEqual(held), "saved file")
-        Dim settings As Object = form.GetType().Assembly.GetType("Q52CertificateUtility.My.MySettings").GetProperty("Default").GetValue(Nothing)
         Expect(CStr(settings.ReportsPath) = folder, "ReportsPath " & CStr(settings.ReportsPath))
     End Sub
 
