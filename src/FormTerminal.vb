@@ -746,6 +746,7 @@ Public Class FormTerminal
         If timerupdateelapsed > 15000 Then ' 15 seconds timer
             AddTextToTextBox("Timeout No Response")
             TimerUpdate1.Enabled = False
+            timerupdateelapsed = 0
             ComPort.Active = False
             Exit Sub
         End If

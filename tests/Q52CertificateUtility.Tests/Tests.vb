@@ -34,7 +34,7 @@ Module Tests
         Run("save certificate", AddressOf SaveTest)
         Run("update certificate", AddressOf UpdateTest)
         Run("port that cannot be opened", AddressOf NotFoundTest)
-        Run("port where nothing answers", AddressOf TimeoutTest)
+        Run("port where nothing answers, then a read", AddressOf TimeoutTest)
         Run("ports that come and go", AddressOf ComeAndGoTest)
         Run("line errors shown", AddressOf LineErrorTest)
         Run("copy the log", AddressOf CopyTest)
@@ -110,6 +110,12 @@ Module Tests
         Click("btnRead")
         Expect(WaitFor(Function() Log.Contains("Read Certificate Timeout1 Error"), 20), "no timeout: " & Log)
         Expect(Find("btnRead").Enabled AndAlso Not Find("btnSaveCert").Enabled, "buttons after timeout")
+        Answer("Open", folder & "new.pem")
+        Click("BtnWrite")
+        Expect(WaitFor(Function() Log.Contains("Timeout No Response"), 25), "no update timeout: " & Log)
+        Combo.SelectedItem = Instrument
+        Click("btnRead")
+        Expect(WaitFor(Function() Log.Contains("Read Certificate Success") OrElse Log.Contains("Error"), 30) AndAlso Log.Contains("Success"), "read after an update timeout: " & Log)
     End Sub
 
     Sub ComeAndGoTest()
