@@ -94,6 +94,8 @@ Namespace Winsoft.ComPort
         Private fd As Integer = -1
         Private ReadOnly received As New List(Of Byte)
         Private WithEvents PollTimer As New System.Windows.Forms.Timer With {.Interval = 50, .Enabled = True}
+        ' The port list changes seldom, so it is scanned once a second, not on every read poll.
+        Private WithEvents PortTimer As New System.Windows.Forms.Timer With {.Interval = 1000, .Enabled = True}
         Private knownPorts As String() = EnumComDevicesFromRegistry()
 
         Public Event Opened As EventHandler
@@ -195,7 +197,9 @@ Namespace Winsoft.ComPort
                 Loop
                 If received.Count > 0 Then RaiseEvent RxChar(Me, EventArgs.Empty)
             End If
+        End Sub
 
+        Private Sub PortTimer_Tick(sender As Object, e As EventArgs) Handles PortTimer.Tick
             ' The list is stored before the events, so a message box that a handler opens (and the
             ' ticks that run under it) does not raise the same change twice.
             Dim ports As String() = EnumComDevicesFromRegistry()
@@ -214,6 +218,7 @@ Namespace Winsoft.ComPort
         Protected Overrides Sub Dispose(disposing As Boolean)
             If disposing Then
                 PollTimer.Dispose()
+                PortTimer.Dispose()
                 If fd >= 0 Then SysClose(fd)
                 fd = -1
             End If
