@@ -427,7 +427,7 @@ Public Class FormTerminal
 
     Sub SendCommand(ByVal Data As String)
         Dim s As New IO.MemoryStream
-        Dim byterr() As Byte
+        Dim sendbytes() As Byte
 
         Dim u8 As New UTF8Encoding()
         Dim buffer() As Byte
@@ -440,9 +440,9 @@ Public Class FormTerminal
             s.WriteByte(2)
             s.Write(buffer, 0, buffer.Length)
             s.WriteByte(13)
-            byterr = s.ToArray()
+            sendbytes = s.ToArray()
             Try
-                ComPort.WriteBytes(byterr)   ' send the command byte array
+                ComPort.WriteBytes(sendbytes)   ' send the command byte array
             Catch ex As ComException
                 MessageBox.Show(ex.Message, Application.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Error)
             End Try
@@ -456,26 +456,27 @@ Public Class FormTerminal
 
     Public Sub SendFile(ByVal Data As String)
         Dim s As New System.IO.MemoryStream
-        Dim byterr() As Byte
+        Dim sendbytes() As Byte
 
         Dim u8 As New System.Text.UTF8Encoding()
-        Dim b1() As Byte
-        Dim b2() As Byte
-        b1 = u8.GetBytes(Data)
-        b2 = u8.GetBytes(Data)
-        ' ReDim takes an upper bound, so b2 becomes one byte longer than b1. The extra last byte
-        ' holds the same Ctrl+Z that is sent, so CertFileSent matches the exact bytes on the wire.
-        ReDim Preserve b2(b1.Length)
-        b2(b2.Length - 1) = 26    'ctrl+z eof
+        Dim filebytes() As Byte
+        Dim comparebytes() As Byte
+        filebytes = u8.GetBytes(Data)
+        comparebytes = u8.GetBytes(Data)
+        ' ReDim takes an upper bound, so comparebytes becomes one byte longer than filebytes. The
+        ' extra last byte holds the same Ctrl+Z that is sent, so CertFileSent matches the exact
+        ' bytes on the wire.
+        ReDim Preserve comparebytes(filebytes.Length)
+        comparebytes(comparebytes.Length - 1) = 26    'ctrl+z eof
         CertFileSent.Clear()
-        CertFileSent.Append(ByteToAscii(b2))
+        CertFileSent.Append(ByteToAscii(comparebytes))
 
         Try
-            s.Write(b1, 0, b1.Length)
+            s.Write(filebytes, 0, filebytes.Length)
             s.WriteByte(26)
-            byterr = s.ToArray()
+            sendbytes = s.ToArray()
             Try
-                ComPort.WriteBytes(byterr)   ' send the command byte array
+                ComPort.WriteBytes(sendbytes)   ' send the command byte array
             Catch ex As ComException
                 MessageBox.Show(ex.Message, Application.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Error)
                 ' Clearing the record on a failed send means the later read-back compare cannot
