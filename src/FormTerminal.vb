@@ -142,7 +142,7 @@ Public Class FormTerminal
 
         If CertPath <> "" Then
             certstr = File.ReadAllText(CertPath) ' open the file
-            AddTextToTextBox("IO: File " + Path.GetFileName(CertPath).ToString + " " + certstr.Length.ToString() + " bytes")
+            AddTextToTextBox("IO: File " + Path.GetFileName(CertPath) + " " + certstr.Length.ToString() + " bytes")
             If certstr.Length > 4096 Then
 
             End If
@@ -351,7 +351,7 @@ Public Class FormTerminal
                     ' received reports 1200.
                     AddTextToTextBox("Certificate Read = " + (sb.ToString().Length - 5).ToString + " bytes")
                 Else
-                    AddTextToTextBox("Certificate Read = " + (sb.ToString().Length - 0).ToString + " bytes")
+                    AddTextToTextBox("Certificate Read = " + sb.ToString().Length.ToString + " bytes")
                 End If
 
                 If VerifyCert = False Then
